@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" MasterPageFile="~/NS/NursesHome.master" AutoEventWireup="false" CodeFile="NS_DischargeRequisition.aspx.vb" Inherits="NS_NS_DischargeRequisition" %>
+<%@ Page Title="" Language="VB" MasterPageFile="~/NS/NursesHome.master" AutoEventWireup="false" CodeBehind="NS_DischargeRequisition.aspx.vb" Inherits="NS_NS_DischargeRequisition" %>
 
 <asp:Content ID="Content3" runat="server" contentplaceholderid="head">
     <title>Nursing</title>
