@@ -6,7 +6,7 @@
         var today = '<%= Date.Today.ToString("dd MMM yyyy")%>';
         var vdate = '<%= Request("vdate")%>';
         $(document).ready(function () {
-
+            $('#btnRefresh').click(function () { $('#<%= btnLoadRequest.ClientID %>').click(); });
         });
     </script>
 </asp:Content>
