@@ -79,7 +79,9 @@ Public Class DischargeRequisitionTests
         Dim day As Date = Date.Today.AddDays(-2).AddHours(8)
         AddRequest(h, "R1", day)
         Dim client As HttpClient = SignIn(h, "U1")
-X, day.AddHours(1))
+        Dim html As String = GetPage(client, "?vdate=" & DayOf(day))
+        Assert.Contains("$('#btnRefresh').click(function () { $('#ctl00_ContentPlaceHolder1_btnLoadRequest').click(); });", html)
+        AddRequest(h, "R2", day.AddHours(1))
         AddRequest(h, "TODAY", Date.Today.AddMinutes(1))
 
         ' The form as the browser posts it, through UpdatePanel1, for the Load Requests button.
