@@ -128,7 +128,7 @@ Public Class DischargeRequisitionTests
             Execute("ALTER TABLE discharge_request_away RENAME TO discharge_request")
         End Try
 
-        Assert.Contains("ShowError('Error','Failed to load discharge requests');", html)
+        Assert.Matches("<script type=""text/javascript"">//<!\[CDATA\[\s*ShowError\('Error','Failed to load discharge requests'\);", html)
         Assert.Contains("GetDischargeRequests", IO.File.ReadAllText(LogFile).Substring(CInt(logged)))
     End Sub
 
