@@ -19,7 +19,7 @@ Public Module Site
 
     ''' <summary>A browser session signed in through the sign-in stand-in.</summary>
     Public Function SignIn(hoCode As String, userCode As String) As HttpClient
-        Dim client As New HttpClient(New HttpClientHandler() With {.AllowAutoRedirect = True}) With {.BaseAddress = New Uri(BaseUrl)}
+        Dim client As New HttpClient() With {.BaseAddress = New Uri(BaseUrl)}
         Dim form As New FormUrlEncodedContent(New Dictionary(Of String, String) From {{"hocode", hoCode}, {"usercode", userCode}, {"username", "Nurse " & userCode}})
         client.PostAsync("/Login.aspx?ReturnUrl=" & Uri.EscapeDataString(PagePath), form).Result.EnsureSuccessStatusCode()
         Return client
