@@ -81,7 +81,7 @@ Partial Class NS_NS_DischargeRequisition
         Dim vlatereq As Boolean = False
         Dim drgrp As DataRow
         Dim totreq As Integer
-        Dim totdisgnreq As Integer
+        Dim totreceipt As Integer
         Dim totmedreturnreq As Integer
         Dim totmedreturn As Integer
         Dim totadvmedsbld As Integer
@@ -346,7 +346,7 @@ Partial Class NS_NS_DischargeRequisition
                     vstfstr = "data-date='" & CommFunctions.GetDateString(drgrp("BillReceipt"), "dd/MM/yyyy hh:mm tt") & "'"
                     ' Appending "" turns a DBNull mode into an empty string before the compare.
                     ' Mode "R" only changes the tooltip wording. The step is still marked
-                    ' completed and still counted in totdisgnreq.
+                    ' completed and still counted in totreceipt.
                     If drgrp("DisBillMode") & "" = "R" Then
                         vheadtxt = "Receipt not required"
                     Else
@@ -355,8 +355,7 @@ Partial Class NS_NS_DischargeRequisition
                     vmincal = DateDiff(DateInterval.Minute, tstamp, drgrp("BillReceipt"))
                     tstamp = drgrp("BillReceipt")
                     vstfstr = vstfstr & " data-delay='" & vmincal & "'"
-                    ' totdisgnreq counts receipts and is shown under "Receipt Generated".
-                    totdisgnreq = totdisgnreq + 1
+                    totreceipt = totreceipt + 1
                 Else
                     vheading = ""
                     vstfstr = ""
@@ -430,7 +429,7 @@ Partial Class NS_NS_DischargeRequisition
             Me.DvInner.InnerHtml = SBStatus.ToString()
             SBStatus.Clear()
             ' Each total counts rows whose step has a timestamp, whatever its delay. The totals
-            ' appear in step order, but the receipt count comes from totdisgnreq.
+            ' appear in step order.
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totreq & "</span></div><div class='SummaryNote'>Discharge Requests</div>")
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totmedreturnreq & "</span></div><div class='SummaryNote'>Medicine Return Requests</div>")
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totmedreturn & "</span></div><div class='SummaryNote'>Medicine Return</div>")
@@ -439,7 +438,7 @@ Partial Class NS_NS_DischargeRequisition
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totdisgenrpt & "</span></div><div class='SummaryNote'>Discharge Summary</div>")
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totdisginit & "</span></div><div class='SummaryNote'>Billing Initiated</div>")
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totdisbilled & "</span></div><div class='SummaryNote'>Bill Generated</div>")
-            SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totdisgnreq & "</span></div><div class='SummaryNote'>Receipt Generated</div>")
+            SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totreceipt & "</span></div><div class='SummaryNote'>Receipt Generated</div>")
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totcleanreq & "</span></div><div class='SummaryNote'>Cleaning Request</div>")
             SBStatus.AppendLine(" <div class='SummaryCount'><span>" & totrmready & "</span></div><div class='SummaryNote'>Room Cleaned</div>")
             Me.divSummaryContent.InnerHtml = SBStatus.ToString()
