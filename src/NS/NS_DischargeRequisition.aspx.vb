@@ -13,7 +13,7 @@ Partial Class NS_NS_DischargeRequisition
         ' The "dd/MM/yyyy" format here must match the format parsed in GetDischargeRequests.
         If String.IsNullOrEmpty(hidvdate.Value) Then
             If Len(Request("vdate")) > 0 Then
-                hidvdate.Value = Request("vdate").ToString()
+                hidvdate.Value = Request("vdate")
             Else
                 hidvdate.Value = DateTime.Now.ToString("dd/MM/yyyy")
             End If
@@ -66,7 +66,7 @@ Partial Class NS_NS_DischargeRequisition
     End Sub
     ''' <summary>
     ''' Builds the request table into DvInner and the per-step totals into divSummaryContent. Each
-    ''' row shows ten steps in fixed order: DR, MRR, MR, AD, ADB, DS, DBI, DBG, RG, CR, RC. A step
+    ''' row shows eleven steps in fixed order: DR, MRR, MR, AD, ADB, DS, DBI, DBG, RG, CR, RC. A step
     ''' counts as done when its timestamp column is not null.
     ''' </summary>
     Sub GetDischargeRequests()
